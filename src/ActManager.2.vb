@@ -463,3 +463,11 @@ Public Enum enumViewMode As Integer
     Detail = 0
     List = 1
 End Enum
+
+''' <summary>
+''' The product ids that Licenser checks a key against.
+''' </summary>
+Public Enum enumPlugin As Integer
+    CURRENTVIEWTOEXCEL = 1
+    A24OFFICE2010 = 2
+End Enum

@@ -3,18 +3,6 @@ Public Class Config
     Private INIFile As String
 
 
-    ''' <summary>
-    ''' The ANSI entry points cannot keep characters outside the system code page.
-    ''' </summary>
-    Private Declare Function WritePrivateProfileString Lib "kernel32" Alias "WritePrivateProfileStringA" _
-(ByVal lpApplicationName As String, ByVal lpKeyName As String, _
-ByVal lpString As String, ByVal lpFileName As String) As Integer
-
-    Private Declare Function GetPrivateProfileString Lib "kernel32" Alias "GetPrivateProfileStringA" _
-   (ByVal lpApplicationName As String, ByVal lpKeyName As String, _
-    ByVal lpDefault As String, ByVal lpReturnedString As String, _
-    ByVal nSize As Int32, ByVal lpFileName As String) As Int32
-
     Public CheckPermission As Boolean = True
     Public WithGroups As Boolean = False
     Public WithLog As Boolean = False

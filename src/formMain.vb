@@ -132,7 +132,7 @@ Public Class formMain
                     End If
                 Next
                 AM.Log("Keine Listenansicht")
-                If AM.GetLanguage = Language.German Then
+                If AM.GetLanguage = enumActVersion.German Then
                     MsgBox("In diese Ansicht ist keine Listenansicht sichtbar.", MsgBoxStyle.Information, "Excel Export")
                 Else
                     MsgBox("There is no grid visible in this view.", MsgBoxStyle.Information, "Excel Export")
@@ -190,7 +190,7 @@ Public Class formMain
                             ' Showing the record refreshes the grid with its data before it is
                             ' exported.
                             AM.App.UIContactManager.ShowContact(C)
-                            If AM.GetLanguage = Language.German Then
+                            If AM.GetLanguage = enumActVersion.German Then
                                 ' The title is "FullName [Company]"; with an empty company the
                                 ' bracket part is left out.
                                 EM.Export(grid, "Kontakt", AM.NZ(C.FullName, "") & IIf(AM.NZ(C.Company, "") <> "", " [" & C.Company & "]", ""))
@@ -206,7 +206,7 @@ Public Class formMain
                         For Each G As Act.Framework.Groups.Group In ActList
                             SetProgressBarList(ProgressBarList.Value + 1)
                             AM.App.UIGroupManager.ShowGroup(G)
-                            If AM.GetLanguage = Language.German Then
+                            If AM.GetLanguage = enumActVersion.German Then
                                 EM.Export(grid, "Gruppe", AM.NZ(G.Name, ""))
                             Else
                                 EM.Export(grid, "Group", AM.NZ(G.Name, ""))
@@ -220,7 +220,7 @@ Public Class formMain
                         For Each C As Act.Framework.Companies.Company In ActList
                             SetProgressBarList(ProgressBarList.Value + 1)
                             AM.App.UICompanyManager.ShowCompany(C)
-                            If AM.GetLanguage = Language.German Then
+                            If AM.GetLanguage = enumActVersion.German Then
                                 EM.Export(grid, "Firma", AM.NZ(C.Name, ""))
                             Else
                                 EM.Export(grid, "Company", AM.NZ(C.Name, ""))
@@ -238,7 +238,7 @@ Public Class formMain
                             For Each O As Act.Framework.Opportunities.Opportunity In ActList
                                 SetProgressBarList(ProgressBarList.Value + 1)
                                 AM.App.UIOpportunityManager.ShowOpportunity(O)
-                                If AM.GetLanguage = Language.German Then
+                                If AM.GetLanguage = enumActVersion.German Then
                                     EM.Export(grid, "Verkaufschance", AM.NZ(O.Name, ""))
                                 Else
                                     EM.Export(grid, "Opportunity", AM.NZ(O.Name, ""))
@@ -325,7 +325,7 @@ Public Class formMain
             End Select
 
             If path <> "" Then
-                If AM.GetLanguage = Language.German Then
+                If AM.GetLanguage = enumActVersion.German Then
                     If MsgBox("Möchten Sie die exportierte Datei starten?", MsgBoxStyle.YesNo, "Datei starten") = MsgBoxResult.Yes Then
                         ' Opens the file with the program Windows associates with its extension.
                         Dim p As System.Diagnostics.Process = _
@@ -350,7 +350,7 @@ Public Class formMain
     Private Sub formMain_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         AM.Log("Open Form")
         Timer.Start()
-        If AM.GetLanguage = Language.German Then
+        If AM.GetLanguage = enumActVersion.German Then
             Me.Text = "Ausgabe wird erstellt..."
         Else
             Me.Text = "Output in progress..."
