@@ -289,7 +289,7 @@ Public Class Plugin
         Me.AM.RemoveButton(Me.AM.ActNames(enumNames.CompanyDetailToolBar), "CurrentViewToExcel_CompanyDetail")
         ' Only this removal is guarded. An exception here is swallowed so logoff continues.
         Try
-            If Me.AM.ActVersion >= 12 Then Me.AM.RemoveButton(Me.AM.ActNames(enumNames.OpportunityToolBar), "CurrentViewToExcel_OpportunityDetail")
+            If Me.AM.ActVersion >= 12 Then Me.AM.RemoveButton(Me.AM.ActNames(enumNames.OpportunityDetailToolBar), "CurrentViewToExcel_OpportunityDetail")
         Catch ex As Exception
         End Try
     End Sub
