@@ -206,9 +206,7 @@ Namespace Act.Framework.Contacts
 
         Public Function GetContactsByID(ByVal SortCriteria As Object, ByVal IDs() As Guid) As ContactList
             Dim Found As New ContactList
-            For Each ID As Guid In IDs
-                Found.AddRange(All.FindAll(Function(r) r.ID = ID))
-            Next
+            Found.AddRange(IDs.SelectMany(Function(ID) All.FindAll(Function(r) r.ID = ID)))
             Return Found
         End Function
     End Class
@@ -232,9 +230,7 @@ Namespace Act.Framework.Groups
 
         Public Function GetGroupsByID(ByVal SortCriteria As Object, ByVal IDs() As Guid) As GroupList
             Dim Found As New GroupList
-            For Each ID As Guid In IDs
-                Found.AddRange(All.FindAll(Function(r) r.ID = ID))
-            Next
+            Found.AddRange(IDs.SelectMany(Function(ID) All.FindAll(Function(r) r.ID = ID)))
             Return Found
         End Function
     End Class
@@ -258,9 +254,7 @@ Namespace Act.Framework.Companies
 
         Public Function GetCompaniesByID(ByVal SortCriteria As Object, ByVal IDs() As Guid) As CompanyList
             Dim Found As New CompanyList
-            For Each ID As Guid In IDs
-                Found.AddRange(All.FindAll(Function(r) r.ID = ID))
-            Next
+            Found.AddRange(IDs.SelectMany(Function(ID) All.FindAll(Function(r) r.ID = ID)))
             Return Found
         End Function
     End Class
