@@ -258,7 +258,7 @@ Namespace Act.UI
         ''' <summary>Reads the view's grids anew from the host's data.</summary>
         Public Sub RefreshView()
             For Each Grid As C1.Win.C1FlexGrid.C1FlexGrid In FindGrids(Me)
-                If Title.Parent Is Nothing Then
+                If Key.EndsWith("List") Then
                     App.ActFramework.FillGrid(Grid, Key, Nothing)
                 Else
                     App.ActFramework.FillGrid(Grid, Grid.Parent.Parent.Name, App.ApplicationState.Current(Key))
