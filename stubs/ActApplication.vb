@@ -257,14 +257,14 @@ Namespace Act.UI
 
         ''' <summary>Reads the view's grids anew from the host's data.</summary>
         Public Sub RefreshView()
+            Dim Current As Record = App.ApplicationState.Current(Key)
             For Each Grid As C1.Win.C1FlexGrid.C1FlexGrid In FindGrids(Me)
                 If Key.EndsWith("List") Then
                     App.ActFramework.FillGrid(Grid, Key, Nothing)
                 Else
-                    App.ActFramework.FillGrid(Grid, Grid.Parent.Parent.Name, App.ApplicationState.Current(Key))
+                    App.ActFramework.FillGrid(Grid, Grid.Parent.Parent.Name, Current)
                 End If
             Next
-            Dim Current As Record = App.ApplicationState.Current(Key)
             Title.Text = If(Current Is Nothing, "", Current.Name)
         End Sub
 
