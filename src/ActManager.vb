@@ -553,6 +553,7 @@ Public Class ActManager
             Case enumActElementType.Histories : TabName = "historyTab"
             Case enumActElementType.Activities : TabName = "activitiesTab"
             Case enumActElementType.Opportunities : TabName = "opportunityTab"
+            Case enumActElementType.Contacts : TabName = "contactsTab"
             Case enumActElementType.Groups, enumActElementType.Companies : TabName = "groupsTab"
             Case enumActElementType.SecondaryContacts : TabName = "secondaryTab"
             Case enumActElementType.Documents : TabName = "libraryTab"

@@ -276,7 +276,7 @@ Public Class formMain
                 Case "XML", "OPENXML"
                     C1XLBook1.CompatibilityMode = C1.C1Excel.CompatibilityMode.NoLimits
                     sfd.DefaultExt = "xml"
-                    sfd.Filter = "*.xml|XML"
+                    sfd.Filter = "XML|*.xml"
                     sfd.FileName = ""
                     ' Cancelling leaves ExportGrid without saving; Timer_Tick then closes the
                     ' form.
@@ -287,7 +287,7 @@ Public Class formMain
                 Case "XLSX"
                     C1XLBook1.CompatibilityMode = C1.C1Excel.CompatibilityMode.NoLimits
                     sfd.DefaultExt = "xlsx"
-                    sfd.Filter = "*.xlsx|XLSX"
+                    sfd.Filter = "XLSX|*.xlsx"
                     sfd.FileName = ""
                     If sfd.ShowDialog <> DialogResult.OK Then Exit Sub
                     path = sfd.FileName
@@ -298,7 +298,7 @@ Public Class formMain
                     ' limits.
                     C1XLBook1.CompatibilityMode = C1.C1Excel.CompatibilityMode.Excel2003
                     sfd.DefaultExt = "xls"
-                    sfd.Filter = "*.xls|XLS"
+                    sfd.Filter = "XLS|*.xls"
                     sfd.FileName = ""
                     If sfd.ShowDialog <> DialogResult.OK Then Exit Sub
                     path = sfd.FileName
@@ -307,7 +307,7 @@ Public Class formMain
                 Case "CSV"
                     C1XLBook1.CompatibilityMode = C1.C1Excel.CompatibilityMode.NoLimits
                     sfd.DefaultExt = "csv"
-                    sfd.Filter = "*.csv|CSV"
+                    sfd.Filter = "CSV|*.csv"
                     sfd.FileName = ""
                     If sfd.ShowDialog <> DialogResult.OK Then Exit Sub
                     path = sfd.FileName
@@ -317,7 +317,7 @@ Public Class formMain
                 Case Else
                     C1XLBook1.CompatibilityMode = C1.C1Excel.CompatibilityMode.NoLimits
                     sfd.DefaultExt = "xlsx"
-                    sfd.Filter = "*.xlsx|XLSX"
+                    sfd.Filter = "XLSX|*.xlsx"
                     sfd.FileName = ""
                     If sfd.ShowDialog <> DialogResult.OK Then Exit Sub
                     path = sfd.FileName

@@ -51,6 +51,8 @@ Public Class ActManagerTests
         CType(AM.GetTab("Notes").Controls(0).Controls(0), C1.Win.C1FlexGrid.C1FlexGrid).Rows(2).Selected = True
         Assert.Same(Notes(1), AM.GetElements(enumActElementType.Notes, True).Item(0))
         Assert.Equal("Key Accounts", AM.GetElements(enumActElementType.Companies, False).Cast(Of Object()).Single()(0))
+        AM.App.ShowView("group")
+        Assert.Equal({"Anna Meier", "Clara Vogt"}, AM.GetElements(enumActElementType.Contacts, False).Cast(Of Object()).Select(Function(v) v(0)))
     End Sub
 
     <Fact>

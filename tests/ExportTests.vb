@@ -26,14 +26,15 @@ Public Class ExportTests
         Dim P As Plugin = Start()
         For Each Format As String() In {({"XLS", "xls", "D0-CF"}), ({"XLSX", "xlsx", "50-4B"}), ({"XML", "xml", "50-4B"}), ({"OPENXML", "xml", "50-4B"}), ({"CSV", "csv", "EF-BB"}), ({"PDF", "xlsx", "50-4B"})}
             P.AM.Config.ExportFormat = Format(0)
-            Dim D As New Dialogs With {.SaveAs = Path.Combine(Output, Format(0) & "." & Format(1))}
+            Dim D As New Dialogs With {.SaveAs = Path.Combine(Output, Format(0))}
             D.Run(Sub() Click(P, "groupList", "CurrentViewToExcel_GroupList"))
-            Dim Bytes As Byte() = File.ReadAllBytes(D.SaveAs)
+            Dim Saved As String = D.SaveAs & "." & Format(1)
+            Dim Bytes As Byte() = File.ReadAllBytes(Saved)
             Assert.Equal(Format(2), BitConverter.ToString(Bytes, 0, 2))
             If Format(0) = "CSV" Then
-                Assert.Equal({"Group,Members", "Key Accounts,3", "Newsletter,5"}, File.ReadAllLines(D.SaveAs))
+                Assert.Equal({"Group,Members", "Key Accounts,3", "Newsletter,5"}, File.ReadAllLines(Saved))
             Else
-                Assert.Equal({"Group", "Members"}, ReadBook(D.SaveAs)(0))
+                Assert.Equal({"Group", "Members"}, ReadBook(Saved)(0))
             End If
         Next
     End Sub
