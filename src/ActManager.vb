@@ -210,7 +210,7 @@ Public Class ActManager
                 Case enumNames.GroupListToolBar
                     colNames.Add("Gruppenliste Symbolleiste") : colNames.Add("Group List Toolbar") : colNames.Add("Barre d'outils liste des groupes") : Return GetCommandBar(colNames)
                 Case enumNames.CompanyListToolBar
-                    colNames.Add("Firmenliste - Symbolleiste") : colNames.Add("Firmenliste Toolbar") : colNames.Add("Company List Toolbar") : colNames.Add("Knoppenbalk Bedrijvenlijst") : colNames.Add("Barra de herramientas Detalles de empresa") : colNames.Add("Barre d'outils liste des Sociétés") : Return GetCommandBar(colNames)
+                    colNames.Add("Firmenliste - Symbolleiste") : colNames.Add("Firmenliste Toolbar") : colNames.Add("Company List Toolbar") : colNames.Add("Knoppenbalk Bedrijvenlijst") : colNames.Add("Barra de herramientas Lista de empresas") : colNames.Add("Barre d'outils liste des Sociétés") : Return GetCommandBar(colNames)
 
                 Case enumNames.OpportunityToolBar
                     colNames.Add("Symboll. Verk.chance") : colNames.Add("Verk.chancen-Symb.") : colNames.Add("Symbol. pot. Aufträge") : colNames.Add("Opportunity List Toolbar") : colNames.Add("Barra de herramientas Lista de oportunidades") : colNames.Add("Outils Liste d'opportunités") : Return GetCommandBar(colNames)

@@ -21,19 +21,19 @@ Namespace Act.UI
 
         Public Const ViewMenu As String = "act-ui://com.act/application/menu/view/"
         ''' <summary>
-        ''' Each view: menu caption, key (its grid's or its record kind's name), German and English
-        ''' toolbar names.
+        ''' Each view: menu caption, key (its grid's or its record kind's name), German, English and
+        ''' Spanish toolbar names.
         ''' </summary>
         Private Shared ReadOnly ViewTable As String(,) = {
-            {"Contact List", "contactList", "Symbolleiste Kontaktliste", "Contact List Toolbar"},
-            {"Group List", "groupList", "Gruppenliste Symbolleiste", "Group List Toolbar"},
-            {"Company List", "companyList", "Firmenliste - Symbolleiste", "Company List Toolbar"},
-            {"Opportunity List", "opportunityList", "Symboll. Verk.chance", "Opportunity List Toolbar"},
-            {"Task List", "taskList", "Symbol. Aufgabenliste", "Task List Toolbar"},
-            {"Contact Detail", "contact", "Symbolleiste Kontaktdetail", "Contact Detail Toolbar"},
-            {"Group Detail", "group", "Gruppendetail Symbolleiste", "Group Detail Toolbar"},
-            {"Company Detail", "company", "Firmendetails - Symbolleiste", "Company Detail Toolbar"},
-            {"Opportunity Detail", "opportunity", "Symbolleiste ""Verkaufschancendetails""", "Opportunity Detail Toolbar"}}
+            {"Contact List", "contactList", "Symbolleiste Kontaktliste", "Contact List Toolbar", "Barra de herramientas de lista de contactos"},
+            {"Group List", "groupList", "Gruppenliste Symbolleiste", "Group List Toolbar", "Barra de herramientas Lista de grupos"},
+            {"Company List", "companyList", "Firmenliste - Symbolleiste", "Company List Toolbar", "Barra de herramientas Lista de empresas"},
+            {"Opportunity List", "opportunityList", "Symboll. Verk.chance", "Opportunity List Toolbar", "Barra de herramientas Lista de oportunidades"},
+            {"Task List", "taskList", "Symbol. Aufgabenliste", "Task List Toolbar", "Barra de herramientas Lista de tareas"},
+            {"Contact Detail", "contact", "Symbolleiste Kontaktdetail", "Contact Detail Toolbar", "Barra de herramientas de detalle del contacto"},
+            {"Group Detail", "group", "Gruppendetail Symbolleiste", "Group Detail Toolbar", "Barra de herramientas Detalles del grupo"},
+            {"Company Detail", "company", "Firmendetails - Symbolleiste", "Company Detail Toolbar", "Barra de herramientas Detalles de empresa"},
+            {"Opportunity Detail", "opportunity", "Symbolleiste ""Verkaufschancendetails""", "Opportunity Detail Toolbar", "Barra de herramientas Detalles de oportunidad"}}
 
         Public Shared Property isAppDeactivated As Boolean = True
         Public Shadows Property Productversion As String = "20.1"
@@ -52,10 +52,11 @@ Namespace Act.UI
             Size = New Size(1000, 600)
             Controls.Add(ViewArea)
             Dim Install As RegistryKey = Registry.LocalMachine.OpenSubKey("Software\Act\Install")
-            Dim German As Boolean = Install IsNot Nothing AndAlso CStr(Install.GetValue("Language", "")).Trim.ToUpper = "DE"
+            Dim Language As String = If(Install Is Nothing, "", CStr(Install.GetValue("Language", "")).Trim.ToUpper)
+            Dim Column As Integer = If(Language = "DE", 2, If(Language = "ES", 4, 3))
             Dim MenuItems As New List(Of CommandBarControl)
             For v As Integer = 0 To ViewTable.GetLength(0) - 1
-                Dim Bar As New CommandBar(ViewTable(v, If(German, 2, 3)), AddressOf RunCommand) With {.Visible = False}
+                Dim Bar As New CommandBar(ViewTable(v, Column), AddressOf RunCommand) With {.Visible = False}
                 Bar.Items.Add(ViewTable(v, 0))
                 Explorer.CommandBarCollection.Add(Bar)
                 Controls.Add(Bar)

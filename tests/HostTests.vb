@@ -52,10 +52,13 @@ Public Class HostTests
     End Sub
 
     <Fact>
-    Public Sub EnglishHostHasNoButtonOnTheOpportunityDetailBar()
+    Public Sub ToolbarsAreFoundByTheirNamesInTheHostsLanguage()
         Dim P As Plugin = Start()
         Assert.NotNull(Button(P, 7))
         Assert.Null(Button(P, 8))
+        P = Start(Language:="ES")
+        Assert.NotNull(Button(P, 2))
+        Assert.NotNull(Button(P, 7))
     End Sub
 
     <Fact>
