@@ -676,14 +676,15 @@ Public Class ActManager
             output = System.Text.RegularExpressions.Regex.Replace(output, "(" & vbCr & ")(" & vbTab & ")+(" & vbCr & ")", vbCr & vbCr, System.Text.RegularExpressions.RegexOptions.IgnoreCase)
             output = System.Text.RegularExpressions.Regex.Replace(output, "(" & vbCr & ")(" & vbTab & ")+", vbCr & vbTab, System.Text.RegularExpressions.RegexOptions.IgnoreCase)
 
-            ' Each pass replaces runs one character longer than the pass before: first three CRs
-            ' become two, then four CRs become two. The number of passes is fixed by the length at
-            ' loop start.
+            ' The first pass shortens every run of three or more CRs to two, and of five or more
+            ' tabs to four, replacing until none is left; the later passes, with needles one
+            ' character longer each time, find nothing more. The number of passes is fixed by the
+            ' length at loop start.
             Dim twocr2 As String = vbCr & vbCr & vbCr
             Dim twotab2 As String = vbTab & vbTab & vbTab & vbTab & vbTab
             For x As Integer = 0 To output.Length - 1
-                output = output.Replace(twocr2, vbCr & vbCr)
-                output = output.Replace(twotab2, vbTab & vbTab & vbTab & vbTab)
+                Do While output.Contains(twocr2) : output = output.Replace(twocr2, vbCr & vbCr) : Loop
+                Do While output.Contains(twotab2) : output = output.Replace(twotab2, vbTab & vbTab & vbTab & vbTab) : Loop
                 twocr2 = twocr2 & vbCr
                 twotab2 = twotab2 & vbTab
             Next
