@@ -43,6 +43,7 @@ Public Class formQuestion
         comboFormat.Items.Clear()
         comboFormat.Items.Add("Excel 1997-2003 (xls)")
         comboFormat.Items.Add("Excel 2007-2013 (xlsx)")
+        comboFormat.Items.Add("Open XML (xml)")
         comboFormat.Items.Add("CSV (csv)")
 
 
