@@ -347,8 +347,10 @@ Public Class Plugin
         ' later through ButtonTimer.
         Me.AddButtons()
         Try
-            ' A new timer is created on every view change. Because ButtonTimer is declared
-            ' WithEvents, assigning it moves the Tick handler to the new instance.
+            ' A new timer is created on every view change; the earlier one is disposed, which stops
+            ' it. Because ButtonTimer is declared WithEvents, assigning it moves the Tick handler to
+            ' the new instance.
+            If Me.ButtonTimer IsNot Nothing Then Me.ButtonTimer.Dispose()
             Me.ButtonTimer = New System.Windows.Forms.Timer
             Me.ButtonTimer.Interval = 2500
             Me.ButtonTimer.Enabled = True
