@@ -165,6 +165,7 @@ Public Class formMain
                 EM.Export(grid, "", "")
             Catch ex As Exception
                 AM.Log("### ExportGrid-> " & ex.Message)
+                MsgBox("### ExportGrid ->" & ex.Message)
             End Try
         Else
             AM.Log("ActList OK")
