@@ -680,13 +680,13 @@ Public Class ActManager
             ' tabs to four, replacing until none is left; the later passes, with needles one
             ' character longer each time, find nothing more. The number of passes is fixed by the
             ' length at loop start.
-            Dim twocr2 As String = vbCr & vbCr & vbCr
-            Dim twotab2 As String = vbTab & vbTab & vbTab & vbTab & vbTab
+            Dim crRun As String = vbCr & vbCr & vbCr
+            Dim tabRun As String = vbTab & vbTab & vbTab & vbTab & vbTab
             For x As Integer = 0 To output.Length - 1
-                Do While output.Contains(twocr2) : output = output.Replace(twocr2, vbCr & vbCr) : Loop
-                Do While output.Contains(twotab2) : output = output.Replace(twotab2, vbTab & vbTab & vbTab & vbTab) : Loop
-                twocr2 = twocr2 & vbCr
-                twotab2 = twotab2 & vbTab
+                Do While output.Contains(crRun) : output = output.Replace(crRun, vbCr & vbCr) : Loop
+                Do While output.Contains(tabRun) : output = output.Replace(tabRun, vbTab & vbTab & vbTab & vbTab) : Loop
+                crRun = crRun & vbCr
+                tabRun = tabRun & vbTab
             Next
 
             ' The result uses LF only; every CR produced above ends up as LF.
