@@ -60,17 +60,13 @@ Public Class formMain
 
                 'Activitycontrol
                 If ctrl.Name.ToUpper = "ACTIVITYCTRL" Then
-                    Dim Obj As Object
-                    Obj = ctrl.Controls(0)
-                    ExportGrid(Obj)
+                    ExportGrid(ctrl.Controls(0))
                     Exit Sub
                 End If
 
                 'C1FlexGrid as control (docked)
                 If ctrl.GetType.ToString = C1Grid Or ctrl.GetType.ToString = ActFlexGrid Then
-                    Dim Obj As Object
-                    Obj = ctrl
-                    ExportGrid(Obj)
+                    ExportGrid(ctrl)
                     Exit Sub
                 End If
 
@@ -329,13 +325,11 @@ Public Class formMain
                 If AM.GetLanguage = enumActVersion.German Then
                     If MsgBox("Möchten Sie die exportierte Datei starten?", MsgBoxStyle.YesNo, "Datei starten") = MsgBoxResult.Yes Then
                         ' Opens the file with the program Windows associates with its extension.
-                        Dim p As System.Diagnostics.Process = _
-                         System.Diagnostics.Process.Start(path)
+                        System.Diagnostics.Process.Start(path)
                     End If
                 Else
                     If MsgBox("Open the export file?", MsgBoxStyle.YesNo, "Open export file") = MsgBoxResult.Yes Then
-                        Dim p As System.Diagnostics.Process = _
-                         System.Diagnostics.Process.Start(path)
+                        System.Diagnostics.Process.Start(path)
                     End If
                 End If
             End If
