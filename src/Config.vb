@@ -66,8 +66,6 @@ Public Class Config
   ByVal Titel As String, _
   ByVal Inhalt As String, _
   ByVal Datei As String) As Integer
-        Dim ret As Integer
-        ret = WritePrivateProfileString(Sektion, Titel, Inhalt, Datei)
-        Return ret
+        Return WritePrivateProfileString(Sektion, Titel, Inhalt, Datei)
     End Function
 End Class
