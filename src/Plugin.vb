@@ -28,9 +28,9 @@ Public Class Plugin
         Try
             If AM.Config.CheckPermission = True Then
                 ' The export permission is the host feature registered under this GUID.
-                Dim F As Object = AM.AppFramework.Features.GetFeature(New Guid("492b52da-ceb8-493b-a90b-fd5c5d7a5468"))
-                If F Is Nothing = False Then
-                    Return AM.AppFramework.CurrentUser.Role.CanI(AM.AppFramework.CurrentUser, CType(F, Feature))
+                Dim F As Feature = AM.AppFramework.Features.GetFeature(New Guid("492b52da-ceb8-493b-a90b-fd5c5d7a5468"))
+                If F IsNot Nothing Then
+                    Return AM.AppFramework.CurrentUser.Role.CanI(AM.AppFramework.CurrentUser, F)
                 End If
             End If
         Catch ex As Exception
